@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="PrecCatheterization.aspx.vb" Inherits="NS_PrecCatheterization" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="PrecCatheterization.aspx.vb" Inherits="NS_PrecCatheterization" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
 <html xmlns="http://www.w3.org/1999/xhtml">
@@ -7,7 +7,7 @@
     <link href="../css/EMRStyle.css" rel="stylesheet" type="text/css" />
     <link href="../css/EMRPatientRecord.css" rel="stylesheet" type="text/css" />
     <link href="../css/NSStyle.css" rel="stylesheet" type="text/css" />
-            <script src="../JS/util.js" type="text/javascript"></script>
+            <script src="../Js/util.js" type="text/javascript"></script>
             <script src="../Js/PtEduEdu.js" type="text/javascript"></script>
             <script src="../Js/moment.min.js" type="text/javascript"></script>
             <script src="../Js/StockIndentRaise.js" type="text/javascript"></script>
@@ -31,7 +31,7 @@
         </ProgressTemplate>
             </asp:UpdateProgress>
     <div>
-        <asp:UpdatePanel ID="UpdatePanel1" runat="server" style="height:100%;">
+        <asp:UpdatePanel ID="UpdatePanel1" runat="server">
             <ContentTemplate>
             <div id="main" style="text-align: left;">
                 <div id="divPatInfo" class="divPatInfo" >
@@ -221,7 +221,7 @@
                             </td>
                             <td>
                                       
-                    <asp:Button ID="btSave" Text="Save[Alt+S]" class="NewButton" Style="height: 30px; width: 100px;"
+                    <asp:Button ID="btSave" Text="Save[Alt+S]" AccessKey="S" class="NewButton" Style="height: 30px; width: 100px;"
                         runat="server" />
                             </td>
                             <td>

@@ -131,18 +131,18 @@ Partial Class NS_PrecCatheterization
         dtprecath_new.Columns.Add("GroupPdCode")
         dtprecath_new.Columns.Add("PD_CODE")
         dtPrecath = _PreCatBll.GetProcedureDataForCath("", "")
-        Dim TestVal As String = ""
-        Dim Units As String = ""
-        Dim checkStatus As String = "N"
         Dim GrpDesc As String = ""
-        Dim TestValcomb As String = ""
         Dim GrpCode As String = ""
         Dim UnitsValcomb As String
-        Dim CheckStatcomb As String = ""
         Dim Onco_No As String = Request("Pt_No").ToString()
         Dim Pdcode_New As String = ""
         For Each row As DataRow In dtPrecath.Rows
             dr = dtprecath_new.NewRow()
+            Dim TestVal As String = ""
+            Dim Units As String = ""
+            Dim checkStatus As String = "N"
+            Dim TestValcomb As String = ""
+            Dim CheckStatcomb As String = ""
             Pdcode_New = row("PD_CODE").ToString()
             Dim dt As DataTable = _PreCatBll.GetGroupDataValues(Onco_No, Pdcode_New)
             Dim counter As Integer = 0
@@ -611,7 +611,7 @@ Partial Class NS_PrecCatheterization
                     ChkBx = PlhPrecathinstr.FindControl("ChkCeck_" + IsCount.ToString() + "")
 
                     If ipRemark IsNot Nothing Then
-                        PrecatBo_Inst.NpoRemark = ipRemark.Text
+                        PrecatBo_Inst.NpoRemark = ipRemark.Text.Trim()
                     Else
                         PrecatBo_Inst.NpoRemark = ""
 
@@ -677,6 +677,7 @@ Partial Class NS_PrecCatheterization
                 Dim aryValues_txtBoxtext As String() = lstSubControls.Split("~")
 
                 For Each cb As CheckBox In _ListOfCheckbox
+                    If Not cb.ID.EndsWith("_" + inx.ToString()) Then Continue For 'only this row's boxes
 
                     If aryValues_txtBoxtext.Length > 1 Then
 
@@ -838,14 +839,9 @@ Partial Class NS_PrecCatheterization
         dtprecath_new.Columns.Add("GroupPdCode")
         dtprecath_new.Columns.Add("PD_CODE")
         dtPrecath = _PreCatBll.GetProcedureDataForCath("", "")
-        Dim TestVal As String = ""
-        Dim Units As String = ""
-        Dim checkStatus As String = "N"
         Dim GrpDesc As String = ""
-        Dim TestValcomb As String = ""
         Dim GrpCode As String = ""
         Dim UnitsValcomb As String
-        Dim CheckStatcomb As String = ""
         Dim Onco_No As String = Request("Pt_No").ToString()
         Dim Pdcode_New As String = ""
         Dim _ListOfCheckbox As List(Of CheckBox) = PlhPrecathinstr.GetAllControlsByType(Of CheckBox)().ToList()
@@ -854,6 +850,11 @@ Partial Class NS_PrecCatheterization
         Savedata = _PreCatBll.GetSavedProcValues(pic_pt_no, pic_Ip_No, Pic_slno, Date.MinValue)
         For Each row As DataRow In dtPrecath.Rows
             dr = dtprecath_new.NewRow()
+            Dim TestVal As String = ""
+            Dim Units As String = ""
+            Dim checkStatus As String = "N"
+            Dim TestValcomb As String = ""
+            Dim CheckStatcomb As String = ""
             Pdcode_New = row("PD_CODE").ToString()
             Dim dt As DataTable = _PreCatBll.GetGroupDataValues(Onco_No, Pdcode_New)
             Dim counter As Integer = 0
