@@ -98,10 +98,12 @@ case "${1:-}" in
         serve
         trap stop EXIT
         dotnet build tests/Tests.vbproj -nologo -v q -clp:ErrorsOnly
-        mono "$NUGET/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" tests/bin/Tests.dll -noshadow | tee "$RUN/tests.log"
-        status=${PIPESTATUS[0]}
-        sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\).*/tests: \1 total, \3 failed/p' "$RUN/tests.log" | tail -n 1 |
-            awk '{ printf "tests: %d passed, %d failed\n", $2 - $4, $4 }'
+        status=0
+        mono "$NUGET/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" tests/bin/Tests.dll -noshadow |
+            tee "$RUN/tests.log" || status=$?
+        # the closing line in the plain form "N passed, N failed"
+        sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\).*/\1 \2 \3/p' "$RUN/tests.log" |
+            awk '{ printf "tests: %d passed, %d failed\n", $1 - $2 - $3, $2 + $3 }'
         exit "$status"
         ;;
     start)
