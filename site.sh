@@ -2,7 +2,7 @@
 # Builds and serves the pre-catheterization page: PostgreSQL, Mono's FastCGI server and nginx, all on loopback.
 #   bash site.sh test    installs what is missing, loads db/, builds, starts the site, runs the tests, stops it
 #   bash site.sh start   the same without the tests: the site stays up on http://127.0.0.1:8080/
-#   bash site.sh stop    stops the servers that start began
+#   bash site.sh stop    stops the servers that start began (the site and PostgreSQL)
 set -euo pipefail
 cd "$(dirname "$0")"
 ROOT=$PWD
@@ -24,17 +24,21 @@ install_missing() {
     fi
 }
 
+# runs a PostgreSQL program (initdb, pg_ctl) as the postgres user
+pg() {
+    local program=$1
+    shift
+    runuser -u postgres -- "$(ls -d /usr/lib/postgresql/*/bin | sort -V | tail -n 1)/$program" "$@"
+}
+
 load_db() {
-    local pgbin
-    pgbin=$(ls -d /usr/lib/postgresql/*/bin | sort -V | tail -n 1)
     mkdir -p "$RUN"
     if [ ! -f "$RUN/pg/PG_VERSION" ]; then
         install -d -o postgres "$RUN/pg"
-        runuser -u postgres -- "$pgbin/initdb" -D "$RUN/pg" -U postgres --auth=trust >/dev/null
+        pg initdb -D "$RUN/pg" -U postgres --auth=trust >/dev/null
     fi
-    if ! runuser -u postgres -- "$pgbin/pg_ctl" -D "$RUN/pg" status >/dev/null; then
-        runuser -u postgres -- "$pgbin/pg_ctl" -D "$RUN/pg" -l "$RUN/pg/server.log" -w \
-            -o "-p $DBPORT -c listen_addresses=127.0.0.1 -k /tmp" start >/dev/null
+    if ! pg pg_ctl -D "$RUN/pg" status >/dev/null; then
+        pg pg_ctl -D "$RUN/pg" -l "$RUN/pg/server.log" -w -o "-p $DBPORT -c listen_addresses=127.0.0.1 -k /tmp" start >/dev/null
     fi
     PGOPTIONS='-c client_min_messages=warning' psql -h 127.0.0.1 -p "$DBPORT" -U postgres -q -v ON_ERROR_STOP=1 \
         -c "DROP DATABASE IF EXISTS $DBNAME WITH (FORCE)" -c "CREATE DATABASE $DBNAME"
@@ -42,7 +46,7 @@ load_db() {
         -f db/schema.sql -f db/masters.sql -f db/example.sql
 }
 
-stop() {
+stop_site() {
     local name
     for name in nginx fastcgi; do
         if [ -f "$RUN/$name.pid" ]; then
@@ -53,8 +57,15 @@ stop() {
     sleep 1
 }
 
+stop() {
+    stop_site
+    if [ -f "$RUN/pg/postmaster.pid" ]; then
+        pg pg_ctl -D "$RUN/pg" -m fast stop >/dev/null
+    fi
+}
+
 serve() {
-    stop
+    stop_site
     dotnet build src/App.vbproj -nologo -v q -clp:ErrorsOnly
     # Mono compiles each .aspx with vbnc from PATH: src/stubs/vbnc stands in for it.
     PATH="$ROOT/src/stubs:$PATH" nohup fastcgi-mono-server4 /applications=/:"$ROOT/src" \
