@@ -40,10 +40,13 @@ load_db() {
     if ! pg pg_ctl -D "$RUN/pg" status >/dev/null; then
         pg pg_ctl -D "$RUN/pg" -l "$RUN/pg/server.log" -w -o "-p $DBPORT -c listen_addresses=127.0.0.1 -k /tmp" start >/dev/null
     fi
-    PGOPTIONS='-c client_min_messages=warning' psql -h 127.0.0.1 -p "$DBPORT" -U postgres -q -v ON_ERROR_STOP=1 \
-        -c "DROP DATABASE IF EXISTS $DBNAME WITH (FORCE)" -c "CREATE DATABASE $DBNAME"
-    PGOPTIONS='-c client_min_messages=warning' psql -h 127.0.0.1 -p "$DBPORT" -U postgres -d "$DBNAME" -q -v ON_ERROR_STOP=1 \
-        -f db/schema.sql -f db/masters.sql -f db/example.sql
+    sql -c "DROP DATABASE IF EXISTS $DBNAME WITH (FORCE)" -c "CREATE DATABASE $DBNAME"
+    sql -d "$DBNAME" -f db/schema.sql -f db/masters.sql -f db/example.sql
+}
+
+# runs psql against the site's PostgreSQL server, stopping at the first error
+sql() {
+    PGOPTIONS='-c client_min_messages=warning' psql -h 127.0.0.1 -p "$DBPORT" -U postgres -q -v ON_ERROR_STOP=1 "$@"
 }
 
 stop_site() {
