@@ -4,9 +4,9 @@ CREATE TABLE patient (
     pt_no        varchar(20) PRIMARY KEY,
     ptc_ptname   varchar(100) NOT NULL,
     gender       varchar(1) NOT NULL,
-    ptn_yearage  integer NOT NULL DEFAULT 0,
-    ptn_monthage integer NOT NULL DEFAULT 0,
-    ptn_dayage   integer NOT NULL DEFAULT 0
+    ptn_yearage  integer,
+    ptn_monthage integer,
+    ptn_dayage   integer
 );
 
 CREATE TABLE admission (

@@ -60,6 +60,10 @@ Public Class PageTests
         Assert.Equal("Semi Private", Site.Div(page, "Div_Room_Type"))
         Assert.Equal("Room 204", Site.Div(page, "Div_Room"))
         Assert.Equal("B-12", Site.Div(page, "Div_Bed_Number"))
+        'a newborn whose name holds an ampersand, with no year or month age
+        Site.Query("INSERT INTO patient VALUES ('PT1002', 'BABY OF MEENA & RAVI', 'F', NULL, NULL, 3) ON CONFLICT DO NOTHING")
+        page = New Site().GetText("/NS/PrecCatheterization.aspx?Pt_No=PT1002&IpNo=&DoCode=D001")
+        Assert.Equal("Baby Of Meena &amp; Ravi&nbsp;,  <span>F/ 3D</span>", Site.Div(page, "Div_Patient_Name"))
     End Sub
 
     <Fact>

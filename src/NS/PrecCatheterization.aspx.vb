@@ -36,28 +36,28 @@ Partial Class NS_PrecCatheterization
 
                 Div_IP_Number.InnerText = ReqNo
                 ageInfo = _dt.Rows(0)("Gender") + "/ "
-                If Not IsDBNull(_dt.Rows(0)("PTN_YEARAGE")) And _dt.Rows(0)("PTN_YEARAGE") > 0 Then
+                If Not IsDBNull(_dt.Rows(0)("PTN_YEARAGE")) AndAlso _dt.Rows(0)("PTN_YEARAGE") > 0 Then
                     If ageInfo <> "" Then
                         ageInfo += ""
 
                     End If
                     ageInfo = ageInfo & _dt.Rows(0)("PTN_YEARAGE") & "Y "
                 End If
-                If Not IsDBNull(_dt.Rows(0)("PTN_MONTHAGE")) And _dt.Rows(0)("PTN_MONTHAGE") > 0 Then
+                If Not IsDBNull(_dt.Rows(0)("PTN_MONTHAGE")) AndAlso _dt.Rows(0)("PTN_MONTHAGE") > 0 Then
                     If ageInfo <> "" Then
                         ageInfo += ""
                     End If
                     ageInfo = ageInfo & _dt.Rows(0)("PTN_MONTHAGE") & "M "
                 End If
 
-                If Not IsDBNull(_dt.Rows(0)("PTN_DAYAGE")) And _dt.Rows(0)("PTN_DAYAGE") > 0 Then
+                If Not IsDBNull(_dt.Rows(0)("PTN_DAYAGE")) AndAlso _dt.Rows(0)("PTN_DAYAGE") > 0 Then
                     If ageInfo <> "" Then
                         ageInfo += ""
                     End If
                     ageInfo = ageInfo & _dt.Rows(0)("PTN_DAYAGE") & "D"
                 End If
 
-                Div_Patient_Name.InnerHtml = PatientName + "&nbsp;, " + " <span>" + ageInfo + "</span>"
+                Div_Patient_Name.InnerHtml = Server.HtmlEncode(PatientName) + "&nbsp;, " + " <span>" + Server.HtmlEncode(ageInfo) + "</span>"
 
             End If
             Dim dtbed As DataTable
