@@ -14,27 +14,27 @@ Partial Class NS_PrecCatheterization
     Private Sub LoadPatientInfo() 'get patient information
         Dim dept_unit, bed_no, room_TYPE, PatientName As String
         bed_no = ""
-        Dim PageNo, ageInfo As String
+        Dim PtNo, ageInfo As String
         Dim _PatientBll As New Cylaza.Mediware.CAS.Domain.PatientBLL
         Dim _InPatientBll As New InPatientBLL
         Dim _dt As New DataTable()
         Dim _dtBed As New DataTable()
-        Dim ReqNo As String
+        Dim IpNo As String
         Dim Doctor_Code As String
-        PageNo = Request("Pt_No")
-        ReqNo = Request("IpNo")
+        PtNo = Request("Pt_No")
+        IpNo = Request("IpNo")
         dept_unit = Request("AdmitDate")
         Doctor_Code = Request("DoCode")
 
         Try
 
-            If PageNo.Length > 0 Then
+            If PtNo.Length > 0 Then
 
-                _dt = _PatientBll.GetPatientById(PageNo, "", "", "", "")
-                Div_Patient_ID.InnerText = PageNo
+                _dt = _PatientBll.GetPatientById(PtNo, "", "", "", "")
+                Div_Patient_ID.InnerText = PtNo
                 PatientName = StrConv(_dt.Rows(0)("PTC_PTNAME").ToString.Replace("..", "."), VbStrConv.ProperCase)
 
-                Div_IP_Number.InnerText = ReqNo
+                Div_IP_Number.InnerText = IpNo
                 ageInfo = _dt.Rows(0)("Gender") + "/ "
                 If Not IsDBNull(_dt.Rows(0)("PTN_YEARAGE")) AndAlso _dt.Rows(0)("PTN_YEARAGE") > 0 Then
                     If ageInfo <> "" Then
@@ -66,8 +66,8 @@ Partial Class NS_PrecCatheterization
             DOB = Nothing
             Dim Acc_number As String
             Dim BedFound As Boolean = False
-            If ReqNo.Length > 0 Then
-                dtbed = _InPatientBll.GetPatientBedInfoById(ReqNo, "")
+            If IpNo.Length > 0 Then
+                dtbed = _InPatientBll.GetPatientBedInfoById(IpNo, "")
 
                 dept_unit = dtbed.Rows(0)("Nursing_Station")
                 Div_Nursing_Station.InnerText = dept_unit
@@ -86,8 +86,8 @@ Partial Class NS_PrecCatheterization
             End If
 
             ''height and weight''
-            If PageNo.Length > 0 Then
-                Dim dt_HW As DataTable = _PreCatBll.GetHeightWeightByPtNo(PageNo)
+            If PtNo.Length > 0 Then
+                Dim dt_HW As DataTable = _PreCatBll.GetHeightWeightByPtNo(PtNo)
                 If dt_HW.Rows.Count > 0 Then
                     Div_Height.InnerText = dt_HW.Rows(0)("OPN_HEIGHT") & " " & "Cm"
                     Div_Weight.InnerText = dt_HW.Rows(0)("OPN_WEIGHT") & " " & "Kg"
@@ -108,10 +108,10 @@ Partial Class NS_PrecCatheterization
         dtSaved.Columns.Add("PT_NO")
         dtSaved.Columns.Add("IP_NO")
         dtSaved.Columns.Add("ENTRYDATE")
-        Dim Onco_No, Req_No As String
-        Onco_No = Request("Pt_No").ToString()
-        Req_No = Request("IpNo").ToString()
-        dtSaved = _PreCatBll.GetMasterDataForPatient(Onco_No, Req_No)
+        Dim PtNo, IpNo As String
+        PtNo = Request("Pt_No").ToString()
+        IpNo = Request("IpNo").ToString()
+        dtSaved = _PreCatBll.GetMasterDataForPatient(PtNo, IpNo)
         RptPrevData.DataSource = dtSaved
         RptPrevData.DataBind()
     End Sub
@@ -134,7 +134,7 @@ Partial Class NS_PrecCatheterization
         Dim GrpDesc As String = ""
         Dim GrpCode As String = ""
         Dim UnitsValcomb As String
-        Dim Onco_No As String = Request("Pt_No").ToString()
+        Dim PtNo As String = Request("Pt_No").ToString()
         Dim Pdcode_New As String = ""
         For Each row As DataRow In dtPrecath.Rows
             dr = dtprecath_new.NewRow()
@@ -144,7 +144,7 @@ Partial Class NS_PrecCatheterization
             Dim TestValcomb As String = ""
             Dim CheckStatcomb As String = ""
             Pdcode_New = row("PD_CODE").ToString()
-            Dim dt As DataTable = _PreCatBll.GetGroupDataValues(Onco_No, Pdcode_New)
+            Dim dt As DataTable = _PreCatBll.GetGroupDataValues(PtNo, Pdcode_New)
             Dim counter As Integer = 0
             If dt.Rows.Count > 0 And dt IsNot Nothing Then
                 For Each combRow As DataRow In dt.Rows
@@ -180,7 +180,7 @@ Partial Class NS_PrecCatheterization
                 dr("GroupPdCode") = CheckStatcomb
                 dr("PD_CODE") = Pdcode_New
             Else
-                Dim dtTestValues As DataTable = _PreCatBll.GetTestValues(Onco_No, Pdcode_New)
+                Dim dtTestValues As DataTable = _PreCatBll.GetTestValues(PtNo, Pdcode_New)
                 If dtTestValues.Rows.Count > 0 Then
                     If dtTestValues.Rows(0)("TEST_CHAR_RES").ToString <> "" Then
                         TestVal = dtTestValues.Rows(0)("TEST_CHAR_RES").ToString
@@ -320,20 +320,20 @@ Partial Class NS_PrecCatheterization
                     Dim litAnes As HtmlGenericControl = New HtmlGenericControl("ul")
 
                     If dtInstructionDataMaster.Rows(DtRowCnt)("PCC_DESC").ToString() = "Anaesthologist to be informed" Then
-                        Dim ChkbxSub1N As New CheckBox()
-                        ChkbxSub1N.ID = "ChkAnaesY_" + DtRowCnt.ToString()
-                        ChkbxSub1N.Attributes.Add("onclick", "javascript:mutex(this)")
-                        ChkbxSub1N.Text = "Yes"
-                        ChkbxSub1N.CssClass = "checkclass"
-                        tblCell_ControlType.Controls.Add(ChkbxSub1N)
-                        Dim ChkbxSub1Y As New CheckBox()
-                        ChkbxSub1Y.ID = "ChkAnaesN_" + DtRowCnt.ToString()
-                        ChkbxSub1Y.CssClass = "checkclass"
-                        ChkbxSub1Y.Attributes.Add("onclick", "javascript:mutex(this)")
-                        ChkbxSub1Y.Text = "No"
+                        Dim ChkbxAnaesY As New CheckBox()
+                        ChkbxAnaesY.ID = "ChkAnaesY_" + DtRowCnt.ToString()
+                        ChkbxAnaesY.Attributes.Add("onclick", "javascript:mutex(this)")
+                        ChkbxAnaesY.Text = "Yes"
+                        ChkbxAnaesY.CssClass = "checkclass"
+                        tblCell_ControlType.Controls.Add(ChkbxAnaesY)
+                        Dim ChkbxAnaesN As New CheckBox()
+                        ChkbxAnaesN.ID = "ChkAnaesN_" + DtRowCnt.ToString()
+                        ChkbxAnaesN.CssClass = "checkclass"
+                        ChkbxAnaesN.Attributes.Add("onclick", "javascript:mutex(this)")
+                        ChkbxAnaesN.Text = "No"
                         tblCell_ControlType.Controls.Add(New LiteralControl("&nbsp;"))
                         tblCell_ControlType.Controls.Add(New LiteralControl("&nbsp;"))
-                        tblCell_ControlType.Controls.Add(ChkbxSub1Y)
+                        tblCell_ControlType.Controls.Add(ChkbxAnaesN)
                         tblCell_ControlType.Controls.Add(New LiteralControl("&nbsp;"))
 
 
@@ -490,7 +490,7 @@ Partial Class NS_PrecCatheterization
 
                 tblInstructions = CType(PlhPrecathinstr.FindControl("TabMasterInstructions"), HtmlTable)
 
-                Dim ChkBxPIstr, ChkBxn As CheckBox
+                Dim ChkBxAnaesY, ChkBxAnaesN As CheckBox
 
                 For IsCount As Integer = 0 To tblInstructions.Controls.Count - 1
 
@@ -550,16 +550,16 @@ Partial Class NS_PrecCatheterization
 
                     End If
 
-                    ChkBxPIstr = CType(PlhPrecathinstr.FindControl("ChkAnaesY_" + IsCount.ToString()), CheckBox) 'function for anesthesiologist control type
-                    ChkBxn = CType(PlhPrecathinstr.FindControl("ChkAnaesN_" + IsCount.ToString()), CheckBox)
+                    ChkBxAnaesY = CType(PlhPrecathinstr.FindControl("ChkAnaesY_" + IsCount.ToString()), CheckBox) 'function for anesthesiologist control type
+                    ChkBxAnaesN = CType(PlhPrecathinstr.FindControl("ChkAnaesN_" + IsCount.ToString()), CheckBox)
 
 
-                    If Not ChkBxPIstr Is Nothing Then
-                        If ChkBxPIstr.Checked = True Then
-                            pdvalues += ChkBxPIstr.Text
+                    If Not ChkBxAnaesY Is Nothing Then
+                        If ChkBxAnaesY.Checked = True Then
+                            pdvalues += ChkBxAnaesY.Text
 
-                        ElseIf ChkBxn.Checked = True Then
-                            pdvalues += ChkBxn.Text
+                        ElseIf ChkBxAnaesN.Checked = True Then
+                            pdvalues += ChkBxAnaesN.Text
                         End If
 
                     End If
@@ -734,12 +734,12 @@ Partial Class NS_PrecCatheterization
                 End If
             End If
 
-            Dim ipRemark_fee As TextBox
-            ipRemark_fee = CType(PlhPrecathinstr.FindControl("txtcontroltype_" + inx.ToString()), TextBox)
+            Dim ipRemark As TextBox
+            ipRemark = CType(PlhPrecathinstr.FindControl("txtcontroltype_" + inx.ToString()), TextBox)
 
-            If Not ipRemark_fee Is Nothing Then
+            If Not ipRemark Is Nothing Then
 
-                ipRemark_fee.Text = Saveddata.Rows(inx)("PIC_NPOREMARK").ToString()
+                ipRemark.Text = Saveddata.Rows(inx)("PIC_NPOREMARK").ToString()
 
             End If
         Next
@@ -843,7 +843,7 @@ Partial Class NS_PrecCatheterization
         Dim GrpDesc As String = ""
         Dim GrpCode As String = ""
         Dim UnitsValcomb As String
-        Dim Onco_No As String = Request("Pt_No").ToString()
+        Dim PtNo As String = Request("Pt_No").ToString()
         Dim Pdcode_New As String = ""
         Dim _ListOfCheckbox As List(Of CheckBox) = PlhPrecathinstr.GetAllControlsByType(Of CheckBox)().ToList()
         Dim _ListOfTextbox As List(Of TextBox) = PlhPrecathinstr.GetAllControlsByType(Of TextBox)().ToList()
@@ -857,7 +857,7 @@ Partial Class NS_PrecCatheterization
             Dim TestValcomb As String = ""
             Dim CheckStatcomb As String = ""
             Pdcode_New = row("PD_CODE").ToString()
-            Dim dt As DataTable = _PreCatBll.GetGroupDataValues(Onco_No, Pdcode_New)
+            Dim dt As DataTable = _PreCatBll.GetGroupDataValues(PtNo, Pdcode_New)
             Dim counter As Integer = 0
             If dt.Rows.Count > 0 And dt IsNot Nothing Then
                 For Each combRow As DataRow In dt.Rows
@@ -893,7 +893,7 @@ Partial Class NS_PrecCatheterization
                 dr("GroupPdCode") = CheckStatcomb
                 dr("PD_CODE") = Pdcode_New
             Else
-                Dim dtTestValues As DataTable = _PreCatBll.GetTestValues(Onco_No, Pdcode_New)
+                Dim dtTestValues As DataTable = _PreCatBll.GetTestValues(PtNo, Pdcode_New)
                 If dtTestValues.Rows.Count > 0 Then
                     If dtTestValues.Rows(0)("TEST_CHAR_RES").ToString <> "" Then
                         TestVal = dtTestValues.Rows(0)("TEST_CHAR_RES").ToString
