@@ -18,13 +18,10 @@ Partial Class NS_PrecCatheterization
         Dim _PatientBll As New Cylaza.Mediware.CAS.Domain.PatientBLL
         Dim _InPatientBll As New InPatientBLL
         Dim _dt As New DataTable()
-        Dim _dtBed As New DataTable()
         Dim IpNo As String
-        Dim Doctor_Code As String
         PtNo = Request("Pt_No")
         IpNo = Request("IpNo")
         dept_unit = Request("AdmitDate")
-        Doctor_Code = Request("DoCode")
 
         Try
 
@@ -61,11 +58,6 @@ Partial Class NS_PrecCatheterization
 
             End If
             Dim dtbed As DataTable
-            Dim gen As New GenFunction
-            Dim DOB As Date
-            DOB = Nothing
-            Dim Acc_number As String
-            Dim BedFound As Boolean = False
             If IpNo.Length > 0 Then
                 dtbed = _InPatientBll.GetPatientBedInfoById(IpNo, "")
 
@@ -118,8 +110,6 @@ Partial Class NS_PrecCatheterization
 
     Private Sub Fillrepeater()
 
-        Dim ContDataType As String
-        Dim PdCode As String
         Dim dr As DataRow
         Dim dtPrecath As DataTable
         dtPrecath = New DataTable
@@ -133,7 +123,6 @@ Partial Class NS_PrecCatheterization
         dtPrecath = _PreCatBll.GetProcedureDataForCath("", "")
         Dim GrpDesc As String = ""
         Dim GrpCode As String = ""
-        Dim UnitsValcomb As String
         Dim PtNo As String = Request("Pt_No").ToString()
         Dim Pdcode_New As String = ""
         For Each row As DataRow In dtPrecath.Rows
@@ -463,7 +452,6 @@ Partial Class NS_PrecCatheterization
                         If chk_user.Checked = True Then
 
                             Dim pc_slno As String = ""
-                            Dim slno As String = ""
                             Dim pdcode As String = ""
                             Dim testval As String = ""
                             pc_slno = CType(.Items(intcount).FindControl("lblSlno"), Label).Text
@@ -496,13 +484,8 @@ Partial Class NS_PrecCatheterization
 
                     Dim PCSlno As String
                     Dim pdvalues As String
-                    Dim Pushed_sub_values As List(Of String)
-                    Dim UnPushed_sub_values As List(Of String)
-                    Dim TxtbxvalsUPush As TextBox
                     Dim CntrlUl2 As Control
                     Dim ChkBxPIstrChrNumFld As CheckBox
-                    Dim ichkval As Integer
-                    Dim ipRemarkSub As TextBox
                     Dim PrecatBo_Inst As PreCatherizationDto
                     PrecatBo_Inst = New PreCatherizationDto
 
@@ -511,8 +494,6 @@ Partial Class NS_PrecCatheterization
                     PrecatBo_Inst.PC_SLNO = PCSlno
 
                     CntrlUl2 = tblInstructions.Controls(IsCount).FindControl("ULelem_" + IsCount.ToString())
-                    Pushed_sub_values = New List(Of String)
-                    UnPushed_sub_values = New List(Of String)
                     pdvalues = ""
 
                     If Not (CntrlUl2 Is Nothing) Then
@@ -564,8 +545,6 @@ Partial Class NS_PrecCatheterization
 
                     End If
 
-                    Dim pdvalues_sub1 As String = ""
-                    Dim pdvalues_sub2 As String = ""
                     Dim TxtboxV1 As TextBox
                     Dim Txtboxhrs As TextBox
 
@@ -660,7 +639,6 @@ Partial Class NS_PrecCatheterization
     Public Sub RefillValues(ByVal pic_pt_no As String, ByVal pic_Ip_No As String, ByVal Pic_slno As String)
 
         Dim _ListOfCheckbox As List(Of CheckBox) = PlhPrecathinstr.GetAllControlsByType(Of CheckBox)().ToList()
-        Dim _ListOfTextbox As List(Of TextBox) = PlhPrecathinstr.GetAllControlsByType(Of TextBox)().ToList()
         Dim Saveddata As New DataTable
         Saveddata = _PreCatBll.GetChildDataValues(pic_pt_no, pic_Ip_No, Pic_slno, Date.MinValue)
 
@@ -827,8 +805,6 @@ Partial Class NS_PrecCatheterization
 
     Private Sub FillProcData(ByVal pic_pt_no As String, ByVal pic_Ip_No As String, ByVal Pic_slno As String)
 
-        Dim ContDataType As String
-        Dim PdCode As String
         Dim dr As DataRow
         Dim dtPrecath As DataTable
         dtPrecath = New DataTable
@@ -842,11 +818,8 @@ Partial Class NS_PrecCatheterization
         dtPrecath = _PreCatBll.GetProcedureDataForCath("", "")
         Dim GrpDesc As String = ""
         Dim GrpCode As String = ""
-        Dim UnitsValcomb As String
         Dim PtNo As String = Request("Pt_No").ToString()
         Dim Pdcode_New As String = ""
-        Dim _ListOfCheckbox As List(Of CheckBox) = PlhPrecathinstr.GetAllControlsByType(Of CheckBox)().ToList()
-        Dim _ListOfTextbox As List(Of TextBox) = PlhPrecathinstr.GetAllControlsByType(Of TextBox)().ToList()
         Dim Savedata As New DataTable
         Savedata = _PreCatBll.GetSavedProcValues(pic_pt_no, pic_Ip_No, Pic_slno, Date.MinValue)
         For Each row As DataRow In dtPrecath.Rows
@@ -954,7 +927,6 @@ Partial Class NS_PrecCatheterization
 
 
                     Dim chk_user As HtmlInputCheckBox
-                    Dim chkstatus As String
 
                     chk_user = CType(.Items(iItem).FindControl("chkSelted"), HtmlInputCheckBox)
 
