@@ -34,23 +34,13 @@ Partial Class NS_PrecCatheterization
                 Div_IP_Number.InnerText = IpNo
                 ageInfo = _dt.Rows(0)("Gender") + "/ "
                 If Not IsDBNull(_dt.Rows(0)("PTN_YEARAGE")) AndAlso _dt.Rows(0)("PTN_YEARAGE") > 0 Then
-                    If ageInfo <> "" Then
-                        ageInfo += ""
-
-                    End If
                     ageInfo = ageInfo & _dt.Rows(0)("PTN_YEARAGE") & "Y "
                 End If
                 If Not IsDBNull(_dt.Rows(0)("PTN_MONTHAGE")) AndAlso _dt.Rows(0)("PTN_MONTHAGE") > 0 Then
-                    If ageInfo <> "" Then
-                        ageInfo += ""
-                    End If
                     ageInfo = ageInfo & _dt.Rows(0)("PTN_MONTHAGE") & "M "
                 End If
 
                 If Not IsDBNull(_dt.Rows(0)("PTN_DAYAGE")) AndAlso _dt.Rows(0)("PTN_DAYAGE") > 0 Then
-                    If ageInfo <> "" Then
-                        ageInfo += ""
-                    End If
                     ageInfo = ageInfo & _dt.Rows(0)("PTN_DAYAGE") & "D"
                 End If
 
